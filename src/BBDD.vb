@@ -87,9 +87,10 @@ Public MustInherit Class BBDD
     ''' <returns></returns>
     Protected Friend Function DateToSQLNull(ByVal value As Date) As Object
 
-        ' Date.MinValue marks "no date". SQLTypeToDate produces it for NULL, so a NULL date loads
-        ' and saves back as NULL.
-        If value = Date.MinValue Then
+        ' Date.MinValue and the windows' marker CDate(SqlDateTime.Null), 1900-01-01, both mean
+        ' "no date". SQLTypeToDate produces the marker for NULL, so a NULL date loads and saves
+        ' back as NULL.
+        If value = Date.MinValue OrElse value = CDate(SqlDateTime.Null) Then
 
             Return SqlDateTime.Null
 
@@ -111,7 +112,7 @@ Public MustInherit Class BBDD
 
         If value.Equals(DBNull.Value) Then
 
-            Return Date.MinValue
+            Return CDate(SqlDateTime.Null)
 
         Else
 

@@ -67,8 +67,8 @@ Public Class Constants : Inherits BBDD
                 ' the next save is an UPDATE.
                 Dim dr As DataRow = dt.Rows(0)
                 Me.Id = dr.Item("id").ToString.Trim
-                ' A NULL dataHora becomes Date.MinValue, which DateToSQLNull turns back into NULL
-                ' on save.
+                ' A NULL dataHora becomes the SqlDateTime.Null date, which DateToSQLNull turns back
+                ' into NULL on save.
                 Me.DataHora = SQLTypeToDate(dr.Item("dataHora"))
                 Me.TensioArterialSistolica = dr.Item("tensioArterialSistolica").ToString.Trim
                 Me.TensioArterialDiastolica = dr.Item("tensioArterialDiastolica").ToString.Trim

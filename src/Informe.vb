@@ -91,7 +91,7 @@ Public Class Informe : Inherits Urgencia ' HEREDA DE BBDD
                     Me.Nou = False
                 End If
                 ' These two are always taken from the Urgencia row, whether or not a report was
-                ' found. A NULL end time becomes Date.MinValue.
+                ' found. A NULL end time becomes the SqlDateTime.Null date.
                 Me.DataHoraFi = SQLTypeToDate(dr.Item("dataHoraFi"))
                 Me.IdDestiAlta = dr.Item("idDestiAlta").ToString.Trim
             End If

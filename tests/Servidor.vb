@@ -12,6 +12,8 @@ Public Class ServidorFixture
 
     Public Sub New()
         _Servidor = New SqlServer.Servidor(_Fitxer, Path.Combine(AppContext.BaseDirectory, "FensaDex.sql"))
+        ' As wLogin does at the start, with the script's user.
+        Generic.UsuariActiu = New Usuari().ComprovaUsuari("admin", "admin")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
