@@ -70,12 +70,13 @@ Public Class Constants : Inherits BBDD
                 ' A NULL dataHora becomes the SqlDateTime.Null date, which DateToSQLNull turns back
                 ' into NULL on save.
                 Me.DataHora = SQLTypeToDate(dr.Item("dataHora"))
-                Me.TensioArterialSistolica = dr.Item("tensioArterialSistolica").ToString.Trim
-                Me.TensioArterialDiastolica = dr.Item("tensioArterialDiastolica").ToString.Trim
-                Me.TemperaturaAxilar = dr.Item("temperaturaAxilar").ToString.Trim
-                Me.TemperaturaRectal = dr.Item("temperaturaRectal").ToString.Trim
-                Me.FrequenciaCardiaca = dr.Item("frequenciaCardiaca").ToString.Trim
-                Me.FrequenciaVentricular = dr.Item("frequenciaVentricular").ToString.Trim
+                ' A blank reading, stored as NULL, loads as 0.
+                Me.TensioArterialSistolica = Val(dr.Item("tensioArterialSistolica").ToString)
+                Me.TensioArterialDiastolica = Val(dr.Item("tensioArterialDiastolica").ToString)
+                Me.TemperaturaAxilar = Val(dr.Item("temperaturaAxilar").ToString)
+                Me.TemperaturaRectal = Val(dr.Item("temperaturaRectal").ToString)
+                Me.FrequenciaCardiaca = Val(dr.Item("frequenciaCardiaca").ToString)
+                Me.FrequenciaVentricular = Val(dr.Item("frequenciaVentricular").ToString)
                 Me.IdInfermera = dr.Item("idInfermera").ToString.Trim
                 Me.IdUrgencia = dr.Item("idUrgencia").ToString.Trim
                 Me.Nou = False

@@ -152,7 +152,7 @@ Public Class Usuari
                 .Parameters.AddWithValue("@NOM", StringToSQLNull(Nom))
                 .Parameters.AddWithValue("@COGNOM1", StringToSQLNull(Cognom1))
                 .Parameters.AddWithValue("@COGNOM2", StringToSQLNull(Cognom2))
-                .Parameters.AddWithValue("@GRUPPROFESIONAL", ShortToSQLNull(GrupProfessional))
+                .Parameters.AddWithValue("@GRUPPROFESIONAL", GrupProfessional)
                 .Parameters.AddWithValue("@CONTRASENYA", StringToSQLNull(Contrasenya))
                 .Transaction = sqlTransaction
             End With

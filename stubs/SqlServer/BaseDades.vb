@@ -166,8 +166,10 @@ Public Class BaseDades
         Using cmd = cnn.CreateCommand()
             cmd.CommandText = String.Join(" ", Tradueix(t, SelValors, usats))
             For Each nom In usats.Distinct()
-                Dim valor As Object = DBNull.Value
-                If SelValors IsNot Nothing AndAlso SelValors.ContainsKey(nom) Then valor = SelValors(nom)
+                If SelValors Is Nothing OrElse Not SelValors.ContainsKey(nom) Then
+                    Throw New InvalidOperationException("The parameterized query expects the parameter '" & nom & "', which was not supplied.")
+                End If
+                Dim valor = SelValors(nom)
                 If TypeOf valor Is Date Then valor = CDate(valor).ToString(FormatData, CultureInfo.InvariantCulture)
                 cmd.Parameters.AddWithValue(nom, If(valor, DBNull.Value))
             Next

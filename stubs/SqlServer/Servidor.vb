@@ -438,11 +438,13 @@ Friend Class Sessio
                 Dim n = d(p)
                 noms.Add(Encoding.Unicode.GetString(d, p + 1, n * 2))
                 p += 1 + n * 2
-                If (d(p) And 1) <> 0 Then sortides.Add(noms.Count - 1)
+                Dim estat = d(p)
+                If (estat And 1) <> 0 Then sortides.Add(noms.Count - 1)
                 p += 1
                 tipus.Add(TipusTds.Llegeix(d, p))
                 llista.Add(tipus.Last().LlegeixValor(d, p))
-                If noms.Last() <> "" Then valors(noms.Last()) = llista.Last()
+                ' A parameter sent as DEFAULT (a Nothing value) is not supplied.
+                If noms.Last() <> "" AndAlso (estat And 2) = 0 Then valors(noms.Last()) = llista.Last()
             End While
             If nom = "sp_executesql" Then
                 ' @stmt, then the declaration of the parameters, then their values by name.
