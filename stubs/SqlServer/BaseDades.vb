@@ -3,7 +3,6 @@
 ' script's scalar functions are expanded in place and its procedures run statement by statement.
 Imports System.Globalization
 Imports System.IO
-Imports System.Text
 Imports Microsoft.Data.Sqlite
 
 ''' <summary>

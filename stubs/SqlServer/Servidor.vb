@@ -77,7 +77,7 @@ Friend Class TipusTds
 
     Private ReadOnly Property EsText As Boolean
         Get
-            Return Codi = &HE7 OrElse Codi = &HEF OrElse Codi = &HA7 OrElse Codi = &HAF
+            Return Codi = &HE7
         End Get
     End Property
 
@@ -91,7 +91,6 @@ Friend Class TipusTds
         If SelDeclarat.StartsWith("DATETIME") Then Return New TipusTds(&H6F, 8)
         If {"INTEGER", "REAL", "TEXT", "BLOB"}.Contains(SelDeclarat) Then
             If TypeOf valor Is Long Then Return New TipusTds(&H26, If(SelValors.All(Function(v) IsDBNull(v) OrElse Math.Abs(CLng(v)) <= Integer.MaxValue), 4, 8))
-            If TypeOf valor Is Double Then Return New TipusTds(&H6D, 8)
         End If
         Return New TipusTds(&HE7, If(SelValors.Any(Function(v) TypeOf v Is String AndAlso CStr(v).Length > 4000), &HFFFF, 8000))
     End Function
@@ -99,10 +98,10 @@ Friend Class TipusTds
     Public Shared Function Llegeix(ByVal d As Byte(), ByRef p As Integer) As TipusTds
         Dim codi = d(p)
         Select Case codi
-            Case &H26, &H68, &H6D, &H6F
+            Case &H26, &H6F
                 p += 2
                 Return New TipusTds(codi, d(p - 1))
-            Case &HE7, &HEF, &HA7, &HAF
+            Case &HE7
                 p += 8
                 Return New TipusTds(codi, BitConverter.ToUInt16(d, p - 7))
         End Select
@@ -132,17 +131,13 @@ Friend Class TipusTds
                 bytes = d.Skip(p).Take(llargada).ToArray()
                 p += llargada
             End If
-            Return If(Codi = &HE7 OrElse Codi = &HEF, Encoding.Unicode.GetString(bytes), Encoding.Latin1.GetString(bytes))
+            Return Encoding.Unicode.GetString(bytes)
         End If
         Dim n = d(p)
         p += 1 + n
         If n = 0 Then Return DBNull.Value
         Dim q = p - n
-        Select Case Codi
-            Case &H68 : Return d(q) <> 0
-            Case &H6D : Return If(n = 8, BitConverter.ToDouble(d, q), CDbl(BitConverter.ToSingle(d, q)))
-            Case &H6F : Return Dia0.AddDays(BitConverter.ToInt32(d, q)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(d, q + 4) * 10 / 3.0))
-        End Select
+        If Codi = &H6F Then Return Dia0.AddDays(BitConverter.ToInt32(d, q)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(d, q + 4) * 10 / 3.0))
         Select Case n
             Case 1 : Return CShort(d(q))
             Case 2 : Return BitConverter.ToInt16(d, q)
@@ -185,20 +180,17 @@ Friend Class TipusTds
             Exit Sub
         End If
         w.Write(CByte(Mida))
-        Select Case Codi
-            Case &H68 : w.Write(CByte(If(CBool(valor), 1, 0)))
-            Case &H6D : w.Write(CDbl(valor))
-            Case &H6F
-                Dim data = If(TypeOf valor Is String, Date.Parse(CStr(valor), CultureInfo.InvariantCulture), CDate(valor))
-                w.Write((data.Date - Dia0).Days)
-                w.Write(CUInt(Math.Round(data.TimeOfDay.TotalMilliseconds * 0.3)))
-            Case Else
-                Select Case Mida
-                    Case 1 : w.Write(CByte(valor))
-                    Case 2 : w.Write(CShort(valor))
-                    Case 4 : w.Write(CInt(valor))
-                    Case Else : w.Write(CLng(valor))
-                End Select
+        If Codi = &H6F Then
+            Dim data = If(TypeOf valor Is String, Date.Parse(CStr(valor), CultureInfo.InvariantCulture), CDate(valor))
+            w.Write((data.Date - Dia0).Days)
+            w.Write(CUInt(Math.Round(data.TimeOfDay.TotalMilliseconds * 0.3)))
+            Exit Sub
+        End If
+        Select Case Mida
+            Case 1 : w.Write(CByte(valor))
+            Case 2 : w.Write(CShort(valor))
+            Case 4 : w.Write(CInt(valor))
+            Case Else : w.Write(CLng(valor))
         End Select
     End Sub
 End Class
