@@ -338,7 +338,8 @@ Friend Class Sessio
                 End Select
                 w.Envia(flux)
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            ' The client has gone, or the session broke: its connection ends.
         Finally
             If _Cnn IsNot Nothing Then Desfes() : _Cnn.Dispose()
             _Client.Dispose()
@@ -463,19 +464,22 @@ Friend Class Sessio
     ''' </summary>
     Private Sub Gestor(ByVal d As Byte(), ByVal w As Resposta)
         Dim peticio = BitConverter.ToUInt16(d, CInt(BitConverter.ToUInt32(d, 0)))
-        Dim descriptor = New Byte() {8}.Concat(BitConverter.GetBytes(_Transaccio)).ToArray()
         Select Case peticio
             Case 5
                 _Base.Executa(_Cnn, "BEGIN", Nothing)
                 _Transaccio = Interlocked.Increment(_Comptador)
-                w.EnvChange(8, New Byte() {8}.Concat(BitConverter.GetBytes(_Transaccio)).ToArray(), {0})
+                w.EnvChange(8, Descriptor(), {0})
             Case 7, 8
                 _Base.Executa(_Cnn, If(peticio = 7, "COMMIT", "ROLLBACK"), Nothing)
+                w.EnvChange(If(peticio = 7, CByte(9), CByte(10)), {0}, Descriptor())
                 _Transaccio = 0
-                w.EnvChange(If(peticio = 7, CByte(9), CByte(10)), {0}, descriptor)
         End Select
         w.Done(&HFD, 0, 0, 0)
     End Sub
+
+    Private Function Descriptor() As Byte()
+        Return New Byte() {8}.Concat(BitConverter.GetBytes(_Transaccio)).ToArray()
+    End Function
 
     Private Sub Desfes()
         If _Transaccio = 0 Then Exit Sub
