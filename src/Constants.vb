@@ -82,6 +82,7 @@ Public Class Constants : Inherits BBDD
                 Me.Nou = False
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             cnn.Close()
             da = Nothing
@@ -148,6 +149,7 @@ Public Class Constants : Inherits BBDD
             cmd.ExecuteNonQuery()
 
             tx.Commit()
+            Me.Nou = False
 
             Return True
 

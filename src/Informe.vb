@@ -76,7 +76,6 @@ Public Class Informe : Inherits Urgencia ' HEREDA DE BBDD
                 ' An empty idUrgencia means no report exists. The report fields and Nou are then
                 ' left as they were, so a new object will INSERT on save.
                 If dr.Item("idUrgencia").ToString.Trim <> "" Then
-                    Me.Id = dr.Item("idUrgencia").ToString.Trim
                     Me.Antecedents = dr.Item("antecedents").ToString.Trim
                     Me.MalaltiaActual = dr.Item("malaltiaActual").ToString.Trim
                     Me.MedicacioActual = dr.Item("medicacioActual").ToString.Trim
@@ -90,12 +89,15 @@ Public Class Informe : Inherits Urgencia ' HEREDA DE BBDD
                     Me.IdMetge = dr.Item("idMetge").ToString.Trim
                     Me.Nou = False
                 End If
-                ' These two are always taken from the Urgencia row, whether or not a report was
-                ' found. A NULL end time becomes the SqlDateTime.Null date.
+                ' These three are always taken from the Urgencia row, whether or not a report was
+                ' found, so a new report is keyed by its visit. A NULL end time becomes the
+                ' SqlDateTime.Null date.
+                Me.Id = dr.Item("id").ToString.Trim
                 Me.DataHoraFi = SQLTypeToDate(dr.Item("dataHoraFi"))
                 Me.IdDestiAlta = dr.Item("idDestiAlta").ToString.Trim
             End If
         Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             cnn.Close()
             da = Nothing
@@ -185,6 +187,7 @@ Public Class Informe : Inherits Urgencia ' HEREDA DE BBDD
             cmd.ExecuteNonQuery()
 
             tx.Commit()
+            Me.Nou = False
 
             Return True
 

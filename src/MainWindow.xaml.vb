@@ -229,6 +229,8 @@ Partial Public Class MainWindow
 
     Private Sub RadGridViewCens_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles RadGridViewCens.MouseDoubleClick
         Dim SelectedUrgencia As System.Data.DataRowView = RadGridViewCens.SelectedItem
+        ' A double click on the header or an empty area leaves no row selected.
+        If IsNothing(SelectedUrgencia) Then Exit Sub
         ' Row(0) and Row(1) are the visit and patient ids that MontaGridCens hides. This depends
         ' on the column order returned by GetCens.
         IdUrgenciaActiva = SelectedUrgencia.Row(0).ToString

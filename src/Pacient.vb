@@ -193,8 +193,8 @@ Public Class Pacient
 
     ''' <summary>
     ''' Loads the row with this id into the properties and sets Nou False, so the next AddPacient
-    ''' updates instead of inserting. Any exception ends up in the empty Catch, so the properties
-    ''' set before the failing step stay set.
+    ''' updates instead of inserting. Any exception, a missing row among them, shows its message,
+    ''' and the properties set before the failing step stay set.
     ''' </summary>
     Public Sub GetPacient(ByVal SelIdPacient As String)
         '***********************************
@@ -240,6 +240,7 @@ Public Class Pacient
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             _connexio.Close()
             _adapter = Nothing
@@ -251,9 +252,9 @@ Public Class Pacient
 
     ''' <summary>
     ''' Writes this patient with INSERT when Nou is True and UPDATE by Id otherwise. The statement
-    ''' runs inside one transaction, committed only after ExecuteNonQuery succeeds. True means the
-    ''' statement ran, even if an UPDATE matched no row. On error the message is shown and the
-    ''' result is False.
+    ''' runs inside one transaction, committed only after ExecuteNonQuery succeeds, and then Nou is
+    ''' False, so saving again updates. True means the statement ran, even if an UPDATE matched no
+    ''' row. On error the message is shown and the result is False.
     ''' </summary>
     Public Function AddPacient() As Boolean
         Dim _commandSQL As New SqlClient.SqlCommand
@@ -291,11 +292,13 @@ Public Class Pacient
             End With
             _commandSQL.ExecuteNonQuery()
             _transaction.Commit()
+            Nou = False
 
             Return True
 
         Catch ex As Exception
-            _transaction.Rollback()
+            ' _transaction is still Nothing when Open or BeginTransaction failed.
+            If _transaction IsNot Nothing Then _transaction.Rollback()
             MsgBox(ex.Message)
             Return False
         Finally

@@ -98,8 +98,8 @@ Public Class Triatge
     End Sub
 
     ''' <summary>
-    ''' This method does not check the row count. With no matching row, Rows(0) raises an error that
-    ''' the empty Catch absorbs, and the properties and Nou keep their earlier values.
+    ''' This method does not check the row count. With no matching row, Rows(0) raises an error
+    ''' whose message is shown, and the properties and Nou keep their earlier values.
     ''' </summary>
     Sub GetTriatge(ByVal SelIdTriatge As String)
         Dim da As New SqlClient.SqlDataAdapter
@@ -128,7 +128,7 @@ Public Class Triatge
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         Finally
             SqlCnn.Close()
             da = Nothing
@@ -138,8 +138,7 @@ Public Class Triatge
     End Sub
 
     ''' <summary>
-    ''' A successful INSERT leaves Nou as True, so a second call on the same object issues another
-    ''' INSERT with the same id.
+    ''' A successful save sets Nou False, so a second call on the same object updates the row.
     ''' </summary>
     Function AddTriatge() As Boolean 
         Dim cmd As New SqlClient.SqlCommand
@@ -195,6 +194,7 @@ Public Class Triatge
             cmd.ExecuteNonQuery()
 
             tran.Commit()
+            Me.Nou = False
             AddTriatge = True
 
         Catch ex As Exception

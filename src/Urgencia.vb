@@ -127,8 +127,8 @@ Public Class Urgencia
     End Sub
 
     ''' <summary>
-    ''' This method does not check the row count. With no matching row, Rows(0) raises an error that
-    ''' the empty Catch absorbs, and the properties and Nou keep their earlier values.
+    ''' This method does not check the row count. With no matching row, Rows(0) raises an error
+    ''' whose message is shown, and the properties and Nou keep their earlier values.
     ''' </summary>
     Sub GetUrgencia(ByVal SelIdUrgencia As String)
         Dim da As New SqlClient.SqlDataAdapter
@@ -159,7 +159,7 @@ Public Class Urgencia
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         Finally
             SqlCnn.Close()
             da = Nothing
@@ -169,8 +169,7 @@ Public Class Urgencia
     End Sub
 
     ''' <summary>
-    ''' A successful INSERT leaves Nou as True, so a second call on the same object issues another
-    ''' INSERT with the same id.
+    ''' A successful save sets Nou False, so a second call on the same object updates the row.
     ''' </summary>
     Function AddUrgencia() As Boolean
         Dim cmd As New SqlClient.SqlCommand
@@ -234,6 +233,7 @@ Public Class Urgencia
             cmd.ExecuteNonQuery()
 
             tran.Commit()
+            Me.Nou = False
             AddUrgencia = True
 
         Catch ex As Exception

@@ -52,12 +52,16 @@ Public Class Usuari
         End Set
     End Property
     Private _contrasenya As String
+    ''' <summary>
+    ''' Holds the password as the table keeps it: a value set here is stored as its hash, salted
+    ''' with Id, so Id must be set first. Loading a user copies the stored hash as it is.
+    ''' </summary>
     Public Property Contrasenya As String
         Get
             Return _contrasenya
         End Get
         Set(ByVal value As String)
-            _contrasenya = value
+            _contrasenya = Xifra(Id, value)
         End Set
     End Property
     Private _Nou As Boolean
@@ -88,6 +92,15 @@ Public Class Usuari
     '**************************
     'MÈTODES PRIVATS
     '**************************
+    ''' <summary>
+    ''' PBKDF2 (SHA-256) hash of a password, salted with the user's id. An empty password stays "",
+    ''' which StringToSQLNull stores as NULL.
+    ''' </summary>
+    Private Shared Function Xifra(SelId As String, SelContrasenya As String) As String
+        If SelContrasenya = "" Then Return ""
+        Dim sal As Byte() = Text.Encoding.UTF8.GetBytes("FensaDex:" & SelId)
+        Return Convert.ToBase64String(Security.Cryptography.Rfc2898DeriveBytes.Pbkdf2(SelContrasenya, sal, 600000, Security.Cryptography.HashAlgorithmName.SHA256, 32))
+    End Function
 
     '**************************
     'MÈTODES PÚBLICS
@@ -114,12 +127,12 @@ Public Class Usuari
                 Cognom1 = dataRow.Item("cognom1").ToString.Trim
                 Cognom2 = dataRow.Item("cognom2").ToString.Trim
                 GrupProfessional = dataRow.Item("grupProfesional").ToString.Trim
-                Contrasenya = dataRow.Item("contrasenya").ToString.Trim
+                _contrasenya = dataRow.Item("contrasenya").ToString.Trim
                 Nou = False
                 dataRow = Nothing
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message)
 
         Finally
             conn.Close()
@@ -160,6 +173,7 @@ Public Class Usuari
             sqlCommand.ExecuteNonQuery()
             'Confirma la transacció
             sqlTransaction.Commit()
+            Nou = False
         Catch ex As Exception
             'Es desfà la transacció en cas d'error'
             If sqlTransaction IsNot Nothing Then
@@ -187,11 +201,13 @@ Public Class Usuari
             sql &= " WHERE id=@ID AND contrasenya=@CONTRASENYA"
             sqlCommand.CommandText = sql
             sqlCommand.Parameters.AddWithValue("@ID", SelIdUsuari)
-            sqlCommand.Parameters.AddWithValue("@CONTRASENYA", SelContrasenya)
+            sqlCommand.Parameters.AddWithValue("@CONTRASENYA", Xifra(SelIdUsuari, SelContrasenya))
             sqlCommand.Connection = conn
             dataTable = New DataTable()
             dataAdapter.SelectCommand = sqlCommand
             dataAdapter.Fill(dataTable)
+            ' No row means a wrong code or password.
+            If dataTable.Rows.Count = 0 Then Return Nothing
             If Not IsNothing(dataTable) Then
                 dataRow = dataTable.Rows(0)
                 NouUsuari.Id = dataRow.Item("id").ToString.Trim
@@ -199,12 +215,13 @@ Public Class Usuari
                 NouUsuari.Cognom1 = dataRow.Item("cognom1").ToString.Trim
                 NouUsuari.Cognom2 = dataRow.Item("cognom2").ToString.Trim
                 NouUsuari.GrupProfessional = dataRow.Item("grupProfesional").ToString.Trim
-                NouUsuari.Contrasenya = dataRow.Item("contrasenya").ToString.Trim
+                NouUsuari._contrasenya = dataRow.Item("contrasenya").ToString.Trim
                 NouUsuari.Nou = False
                 dataRow = Nothing
             End If
             Return NouUsuari
         Catch ex As Exception
+            MsgBox(ex.Message)
             Return Nothing
 
         Finally

@@ -161,7 +161,7 @@ Public Class wConstants
 
     Private Sub MostrarConstant()
         With Me.Constant
-            If .DataHora <> SqlDateTime.Null Then
+            If .DataHora <> CDate(SqlDateTime.Null) Then
                 Me.DatePickerDataConstant.SelectedValue = .DataHora
             End If
             Me.TextBoxTemperaturaAxilar.Text = .TemperaturaAxilar

@@ -60,6 +60,15 @@ Public Class ReglesTests
         Assert.Equal("Eva", llegit.Nom)
         Assert.Single(New Pacient().GetListSegonsCIP(p.CIP).Rows)
         NouPacient("Desprès", "De", "Error", New Date(1975, 1, 1))
+
+        ' With no server there is no transaction to roll back: the message box is still reached.
+        Dim servidor = FensaDex.My.MySettings.Default.DataSource
+        FensaDex.My.MySettings.Default("DataSource") = "localhost,1"
+        Try
+            Assert.Throws(Of PlatformNotSupportedException)(Function() copia.AddPacient())
+        Finally
+            FensaDex.My.MySettings.Default("DataSource") = servidor
+        End Try
     End Sub
 
     <Fact>

@@ -119,6 +119,12 @@ Public Class TreballsTests
         Dim llegida As New Urgencia
         llegida.GetUrgencia(u.Id)
         Assert.Equal(("Cefalea", "AMB", Generic.IdPacientActiu), (llegida.OrientacioDiagnostica, llegida.IdProcedencia, llegida.IdPacient))
+        ' The object that inserted the visit saves it again as an update.
+        u.IdProcedencia = "CAP"
+        Assert.True(u.AddUrgencia())
+        llegida.GetUrgencia(u.Id)
+        Assert.Equal("CAP", llegida.IdProcedencia)
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() llegida.GetUrgencia("CAP"))
     End Sub
 
     <Fact>
@@ -137,6 +143,11 @@ Public Class TreballsTests
         llegit.GetTriatge(primer.Id)
         Assert.Equal((primer.Id, Generic.IdUrgenciaActiva, "B1", "3", New Date(2026, 2, 1, 10, 0, 0), "admin", False),
                      (llegit.Id, llegit.IdUrgencia, llegit.IdBox, llegit.NRU, llegit.DataHora, llegit.IdInfermera, llegit.Nou))
+        primer.IdBox = "B3"
+        Assert.True(primer.AddTriatge())
+        llegit.GetTriatge(primer.Id)
+        Assert.Equal("B3", llegit.IdBox)
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() llegit.GetTriatge("CAP"))
     End Sub
 
     <Fact>
@@ -152,6 +163,7 @@ Public Class TreballsTests
         ' A blank reading is stored as NULL, and the chart leaves it out.
         Assert.True(IsDBNull(llista.Rows(1)("FC")))
         Assert.Equal(120.0, CDbl(llista.Rows(1)("Tsist")))
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() Call New Constants().GetConstant("CAP"))
     End Sub
 
     <Fact>
@@ -177,6 +189,15 @@ Public Class TreballsTests
         Dim llegit As New Informe
         llegit.GetInforme(u.Id)
         Assert.Equal("HTA, DM2", llegit.Antecedents)
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() llegit.GetInforme("CAP"))
+
+        ' A fresh object takes the visit's id from the load and closes that visit.
+        Dim altra = NovaUrgencia(Date.Now)
+        Dim fresc As New Informe
+        fresc.GetInforme(altra.Id)
+        fresc.DataHoraFi = fi
+        Assert.True(fresc.AddInforme())
+        Assert.DoesNotContain(altra.Id, Columna(LlistaCens(), "idUrgencia"))
     End Sub
 
     <Fact>
@@ -185,10 +206,13 @@ Public Class TreballsTests
         Assert.True(nou.AddUsuari())
         Dim llegit As New Usuari
         llegit.GetUsuari("inf01")
-        Assert.Equal(("Núria", "Valls", "Riba", 1S, "secret", False), (llegit.Nom, llegit.Cognom1, llegit.Cognom2, llegit.GrupProfessional, llegit.Contrasenya, llegit.Nou))
+        Assert.Equal(("Núria", "Valls", "Riba", 1S, False), (llegit.Nom, llegit.Cognom1, llegit.Cognom2, llegit.GrupProfessional, llegit.Nou))
+        ' The table keeps a hash of the password, not the password.
+        Assert.NotEqual("secret", llegit.Contrasenya)
         llegit.GrupProfessional = 2
         Assert.True(llegit.AddUsuari())
         Assert.Equal(2S, New Usuari().ComprovaUsuari("inf01", "secret").GrupProfessional)
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() llegit.GetUsuari("cap"))
     End Sub
 
     <Fact>

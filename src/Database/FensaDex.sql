@@ -94,8 +94,8 @@ INSERT INTO TbNRU (id, descripcio) VALUES ('1', N'1 - Ressuscitació'), ('2', N'
 INSERT INTO TbProcedencia (id, descripcio) VALUES ('PM', N'Propi mitjà'), ('AMB', N'Ambulància'), ('CAP', N'Derivat del CAP'), ('HOS', N'Altre hospital');
 INSERT INTO TbEntitatPagadora (id, descripcio) VALUES ('CS', N'CatSalut'), ('MUT', N'Mútua privada'), ('ACC', N'Accident de trànsit'), ('PAR', N'Particular');
 INSERT INTO TbDestiAlta (id, descripcio) VALUES ('DOM', N'Domicili'), ('ING', N'Ingrés'), ('TRA', N'Trasllat a un altre hospital'), ('EXI', N'Èxitus'), ('VOL', N'Alta voluntària');
--- Usuari inicial, de tots els grups: canvieu-ne la contrasenya en entrar.
-INSERT INTO Usuari (id, nom, cognom1, cognom2, grupProfesional, contrasenya) VALUES ('admin', N'Administrador', N'FensaDex', N'', 3, N'admin');
+-- Usuari inicial, de tots els grups, contrasenya admin (desada com el seu hash, vegeu Usuari.Xifra): canvieu-la en entrar.
+INSERT INTO Usuari (id, nom, cognom1, cognom2, grupProfesional, contrasenya) VALUES ('admin', N'Administrador', N'FensaDex', N'', 3, N'XAc+zSu1L/cw/cQYu2GDw8sUoCY8TsTiwDr+pBKAVww=');
 GO
 
 -- NRU del darrer triatge de la urgència.
