@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Lookup row of the TbNRU table. There is no parameterless constructor, so an instance needs
-''' values before GetList or GetBox can be called.
+''' values before GetList or GetNRU can be called.
 ''' </summary>
 Public Class TbNRU
     Inherits BBDD
@@ -66,7 +66,7 @@ Public Class TbNRU
     ''' Reads TbNRU and fills Id and Descripcio from the row with this id. With no matching row, or
     ''' on error, both keep their previous values.
     ''' </summary>
-    Public Sub GetBox(ByVal SelIdNRU As String)
+    Public Sub GetNRU(ByVal SelIdNRU As String)
         '************************
         'Obté les dades d'un NRU
         '************************

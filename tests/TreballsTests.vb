@@ -233,7 +233,7 @@ Public Class TreballsTests
         Dim box As New TbBox("", "")
         box.GetBox("B2")
         Dim nru As New TbNRU("", "")
-        nru.GetBox("5")
+        nru.GetNRU("5")
         Dim desti As New TbDestiAlta("", "")
         desti.GetDesti("ING")
         Dim entitat As New TbEntitatPagadora("", "")
