@@ -108,9 +108,7 @@ Public Class Usuari
     Public Sub GetUsuari(SelIdUsuari As String)
         Dim dataAdapter As New SqlDataAdapter()
         Dim sqlCommand As New SqlCommand()
-        Dim sql As String
         Dim dataTable As DataTable
-        Dim selectCommand As SqlCommand
         Dim dataRow As DataRow
         Dim conn As SqlConnection = GetSqlConnection()
         Try
@@ -142,7 +140,6 @@ Public Class Usuari
         End Try
     End Sub
     Public Function AddUsuari() As Boolean
-        Dim sql As String
         Dim sqlCommand As New SqlCommand()
         Dim sqlConnection As SqlConnection
         Dim sqlTransaction As SqlTransaction = Nothing
@@ -192,7 +189,6 @@ Public Class Usuari
         Dim sqlCommand As New SqlCommand()
         Dim sql As String
         Dim dataTable As DataTable
-        Dim selectCommand As SqlCommand
         Dim dataRow As DataRow
         Dim conn As SqlConnection = GetSqlConnection()
         Dim NouUsuari As New Usuari
