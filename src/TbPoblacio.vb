@@ -48,7 +48,7 @@ Public Class TbPoblacio
     ''' Returns only the towns of the given province, sorted by descripcio. An unknown province
     ''' gives an empty table, and an error gives Nothing.
     ''' </summary>
-    Public Function GetList(ByVal SelidProvincia As String) As DataTable
+    Public Function GetList(ByVal SelIdProvincia As String) As DataTable
         '****************************************************
         'Obté el llistat de les poblacions d'una Provincia
         '****************************************************
@@ -58,7 +58,7 @@ Public Class TbPoblacio
         Try
             With _commandSQL
                 .CommandText = "SELECT * FROM TbPoblacio WHERE idProvincia = @IDPROVINCIA ORDER BY descripcio"
-                .Parameters.AddWithValue("@IDPROVINCIA", SelidProvincia)
+                .Parameters.AddWithValue("@IDPROVINCIA", SelIdProvincia)
                 .Connection = _connexio
             End With
             Dim _datatable As New DataTable

@@ -68,7 +68,7 @@ Class wPacient
             .NumeroDocumentIdentificador = TextBoxNumeroDocId.Text
             ' An empty selection leaves the stored value as it was rather than clearing it.
             If Not IsNothing(ComboBoxPoblacio.SelectedValue) Then .IdPoblacio = ComboBoxPoblacio.SelectedValue
-            If Not IsNothing(ComboBoxSexe.SelectedValue) Then .idSexe = ComboBoxSexe.SelectedValue
+            If Not IsNothing(ComboBoxSexe.SelectedValue) Then .IdSexe = ComboBoxSexe.SelectedValue
             If Not IsNothing(ComboBoxTipusDocId.SelectedValue) Then .TipusDocumentIdentificador = ComboBoxTipusDocId.SelectedValue
             If Not IsNothing(DatePickerDataNaixement.SelectedDate) Then .DataNaixement = DatePickerDataNaixement.SelectedDate
 
