@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' One set of vital-sign readings for a visit. Nou decides whether AddConstant inserts or updates,
-''' and it stays True until GetConstant loads a row.
+''' and it stays True until GetConstant loads a row or AddConstant saves one.
 ''' </summary>
 Public Class Constants : Inherits BBDD
 

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Patient record mapped to the Pacient table. Nou decides whether AddPacient inserts or updates:
-''' it starts True, and only GetPacient sets it False after loading a row.
+''' it starts True, and GetPacient or a successful AddPacient sets it False.
 ''' </summary>
 Public Class Pacient
     Inherits BBDD

@@ -66,7 +66,8 @@ Public Class Triatge
     End Property
 
     ''' <summary>
-    ''' Both constructors set this to True. Only GetTriatge sets it to False, after reading a row.
+    ''' Both constructors set this to True. GetTriatge sets it to False after reading a row, and
+    ''' AddTriatge after a save.
     ''' </summary>
     Private _Nou As Boolean
     Public Property Nou As Boolean

@@ -87,7 +87,8 @@ Public Class Urgencia
 
     Private _Nou As Boolean
     ''' <summary>
-    ''' Both constructors set this to True. Only GetUrgencia sets it to False, after reading a row.
+    ''' Both constructors set this to True. GetUrgencia sets it to False after reading a row, and
+    ''' AddUrgencia after a save.
     ''' </summary>
     Public Overridable Property Nou As Boolean
         Get
